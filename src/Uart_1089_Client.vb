@@ -265,8 +265,8 @@ Public Class Uart_1089_Client
     ''' <summary>ToolStripStatusLabel多執行緒操作UI</summary>
     Delegate Sub IPMTSetUILabeltext(ByRef ctl As ToolStripStatusLabel, ByVal txt As String, ByVal txtcolor As Color)
     Public Sub MTSetUILabeltext(ByRef ctl As ToolStripStatusLabel, ByVal txt As String, ByVal txtcolor As Color)
-        If My.Forms.FrmMain.InvokeRequired Then
-            My.Forms.FrmMain.Invoke(New IPMTSetUILabeltext(AddressOf MTSetUILabeltext), New Object() {ctl, txt, txtcolor})
+        If ctl.Owner.InvokeRequired Then
+            ctl.Owner.Invoke(New IPMTSetUILabeltext(AddressOf MTSetUILabeltext), New Object() {ctl, txt, txtcolor})
         Else
             ctl.Text = txt
             ctl.ForeColor = txtcolor
