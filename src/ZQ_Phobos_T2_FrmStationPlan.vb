@@ -6,7 +6,7 @@ Imports UTS_Core.UTSModule.Application
 Public Class ZQ_Phobos_T2_FrmStationPlan
     Implements IProcessStation
 
-    Private _utsApp As UtsAppForm
+    Private _utsApp As UtsAppForm = UtsAppForm.AppForm
     Private _stationPlan As StationPackagePlan
 
     ''' <summary>

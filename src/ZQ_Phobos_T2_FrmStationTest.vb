@@ -10,7 +10,7 @@ Imports UTS_Core.UTSModule.Application
 Public Class ZQ_Phobos_T2_FrmStationTest
     Implements IProcessStation
 
-    Private _utsApp As UtsAppForm
+    Private _utsApp As UtsAppForm = UtsAppForm.AppForm
     Private _stationPlan As StationPackagePlan
 
     Dim g_ScaleData As ScaleData_Strut

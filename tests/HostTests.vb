@@ -1,0 +1,34 @@
+Imports UTS_Core.UTSModule.Application
+
+Public Class HostTests
+
+    ''' <summary>The host created as the example creates it, with both station forms.</summary>
+    Public Shared Function StationForms(app As UtsAppForm) As Form()
+        Dim tabs = CType(app.Controls(0), TabControl)
+        Return {CType(tabs.TabPages(0).Controls(0), Form), CType(tabs.TabPages(1).Controls(0), Form)}
+    End Function
+
+    <Fact>
+    Public Sub ShowsBothFormsAndLogsStationChange()
+        Dim log As New IO.StringWriter, stdout = Console.Out
+        Console.SetOut(log)
+        Dim app As UtsAppForm
+        Try
+            app = Host.Host.CreateHost({"项目A", "站位1", "测试包1"})
+        Finally
+            Console.SetOut(stdout)
+        End Try
+        Using app
+            Dim tabs = CType(app.Controls(0), TabControl)
+            For Each form In StationForms(app)
+                Assert.Same(tabs, form.Parent.Parent)
+                Assert.Equal(FormBorderStyle.None, form.FormBorderStyle)
+                Assert.Equal(DockStyle.Fill, form.Dock)
+            Next
+            Dim lines = log.ToString.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            Assert.Equal(4, lines.Length)
+            Assert.EndsWith("编辑页面站位变更中，PN：项目A - SN:站位1 - TP:测试包1!", lines(2))
+            Assert.EndsWith("编辑页面站位变更完成。", lines(3))
+        End Using
+    End Sub
+End Class
