@@ -24,6 +24,7 @@ Public Module Host
             tabs.TabPages.Add(page)
             station.ShowForm(page)
             station.StationChanged()
+            SerialDataPump.Start(station)
         Next
         Return app
     End Function

@@ -46,13 +46,18 @@ Partial Class ZQ_Phobos_T2_FrmStationTest
         Me.tss_CommPort.AutoSize = False
         Me.tss_CommPort.Font = New System.Drawing.Font("微软雅黑", 9.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(134, Byte))
         Me.tss_CommPort.Name = "tss_CommPort"
-        Me.tss_CommPort.Size = New System.Drawing.Size(80, 17)
+        Me.tss_CommPort.Size = New System.Drawing.Size(120, 17)
         Me.tss_CommPort.Text = "COM1"
         '
         'timer_Rcvd_Timeout
         '
         Me.timer_Rcvd_Timeout.Enabled = True
         Me.timer_Rcvd_Timeout.Interval = 1
+        '
+        'timer_AutoFindCommPort
+        '
+        Me.timer_AutoFindCommPort.Enabled = True
+        Me.timer_AutoFindCommPort.Interval = 1000
         '
         'ZQ_Phobos_T2_FT_FrmStartionTest
         '

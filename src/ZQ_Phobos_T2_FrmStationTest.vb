@@ -90,7 +90,30 @@ Public Class ZQ_Phobos_T2_FrmStationTest
     End Sub
 
 
+    ''' <summary>
+    ''' Until a frame parses, each tick opens the next port of the list; a port that fails to open
+    ''' gives way to the next one. After the last port the list is read again.
+    ''' </summary>
     Private Sub timer_AutoFindCommPort_Tick(sender As Object, e As EventArgs) Handles timer_AutoFindCommPort.Tick
+        If g_isScal_Connected Then
+            If g_Current_AutoConnectStatus <> AutoConnectComportStatus_Enum.Connected Then
+                g_Current_AutoConnectStatus = AutoConnectComportStatus_Enum.Connected
+                tss_CommPort.Text = SerialPort1.PortName
+                WriteInfoLog($"电子秤已连接：{SerialPort1.PortName}")
+            End If
+            Return
+        End If
+
+        Do While g_port_pointer_for_AutoConnect < g_LstCommPort.Count
+            Dim portName As String = g_LstCommPort(g_port_pointer_for_AutoConnect)
+            g_port_pointer_for_AutoConnect += 1
+            Try
+                If OpenClose_CommPort(portName, OpenClose_Enum.Open) Then Return
+            Catch ex As Exception
+            End Try
+        Loop
+        g_port_pointer_for_AutoConnect = 0
+        UpdateCommportList(g_LstCommPort)
     End Sub
 
     ''' <summary>
@@ -136,10 +159,10 @@ Public Class ZQ_Phobos_T2_FrmStationTest
         End If
 
 
-        ' Only a buffer of exactly 18 characters is parsed. Any other length is discarded whole
+        ' Only a buffer of exactly 21 characters is parsed. Any other length is discarded whole
         ' below.
-        If Strings.Right(g_strRcvd, 2) = vbCrLf OrElse g_strRcvd.Length >= 18 Then
-            If g_strRcvd.Length = 18 Then
+        If Strings.Right(g_strRcvd, 2) = vbCrLf OrElse g_strRcvd.Length >= 21 Then
+            If g_strRcvd.Length = 21 Then
                 ' Characters 6-7 hold the stability code. Any other code drops the buffer.
                 Dim strStability As String = Mid(g_strRcvd, 6, 2).Trim
                 If strStability = "ST" Then
@@ -187,9 +210,22 @@ Public Class ZQ_Phobos_T2_FrmStationTest
 
     End Sub
 
+    ''' <summary>
+    ''' While connected, no new frame for 3 seconds means the scale is lost: the port is closed and
+    ''' the search starts again.
+    ''' </summary>
     Private Sub timer_Rcvd_Timeout_Tick(sender As Object, e As EventArgs) Handles timer_Rcvd_Timeout.Tick
+        If g_Current_AutoConnectStatus <> AutoConnectComportStatus_Enum.Connected OrElse g_ScaleData.updateCnt <> g_LastRcvdDataCnt Then
+            g_LastRcvdDataCnt = g_ScaleData.updateCnt
+            Return
+        End If
+        If (Date.Now - g_LastRcvdData_TimePoint).TotalSeconds < 3 Then Return
 
-
+        g_isScal_Connected = False
+        g_Current_AutoConnectStatus = AutoConnectComportStatus_Enum.Disconnected
+        tss_CommPort.Text = "未连接"
+        WriteInfoLog($"电子秤连接丢失：{SerialPort1.PortName}")
+        OpenClose_CommPort(SerialPort1.PortName, OpenClose_Enum.Close)
     End Sub
 
 

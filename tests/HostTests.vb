@@ -8,6 +8,29 @@ Public Class HostTests
         Return {CType(tabs.TabPages(0).Controls(0), Form), CType(tabs.TabPages(1).Controls(0), Form)}
     End Function
 
+    ''' <summary>Reads a non-public field, by name, of the station form or one of its records.</summary>
+    Public Shared Function Field(target As Object, name As String) As Object
+        Return target.GetType.GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(target)
+    End Function
+
+    ''' <summary>A pair of joined pseudo-terminals, linked as the two paths given.</summary>
+    Public Shared Function PtyPair(a As String, b As String) As Process
+        Dim socat = Process.Start("socat", $"PTY,link={a},raw,echo=0 PTY,link={b},raw,echo=0")
+        Do Until IO.File.Exists(a) AndAlso IO.File.Exists(b)
+            Threading.Thread.Sleep(50)
+        Loop
+        Return socat
+    End Function
+
+    ''' <summary>Runs the host's messages until the condition holds or the seconds run out.</summary>
+    Public Shared Sub WaitFor(condition As Func(Of Boolean), seconds As Integer)
+        Dim deadline = Date.Now.AddSeconds(seconds)
+        Do Until condition() OrElse Date.Now > deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
     <Fact>
     Public Sub ShowsBothFormsAndLogsStationChange()
         Dim log As New IO.StringWriter, stdout = Console.Out
