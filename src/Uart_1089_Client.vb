@@ -67,6 +67,8 @@ Public Class Uart_1089_Client
             ' Only the head item is worked on, and it stays at index 0 until a pass or fail
             ' removes it, so commands finish strictly in queue order.
             Dim DevicePowerON As Uart_1089 = SendDataList.Item(0)
+            ' List.Add from the UI thread counts the item before it stores it; poll again until it is there.
+            If DevicePowerON Is Nothing Then Continue Do
 
             ' Helper threads are started on the first send of an item that has Cycleflag set.
             If DevicePowerON.SendNumber = 1 And DevicePowerON.Cycleflag = True Then

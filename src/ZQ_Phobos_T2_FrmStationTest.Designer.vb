@@ -29,6 +29,9 @@ Partial Class ZQ_Phobos_T2_FrmStationTest
         Me.timer_AutoFindCommPort = New System.Windows.Forms.Timer(Me.components)
         Me.SerialPort1 = New System.IO.Ports.SerialPort(Me.components)
         Me.SerialPort2 = New System.IO.Ports.SerialPort(Me.components)
+        Me.btn_Start = New System.Windows.Forms.Button()
+        Me.Grid1 = New FlexCell.Grid()
+        Me.RichTextBox1 = New System.Windows.Forms.RichTextBox()
         Me.StatusStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -59,11 +62,47 @@ Partial Class ZQ_Phobos_T2_FrmStationTest
         Me.timer_AutoFindCommPort.Enabled = True
         Me.timer_AutoFindCommPort.Interval = 1000
         '
+        'SerialPort2
+        '
+        Me.SerialPort2.PortName = "COM2"
+        '
+        'btn_Start
+        '
+        Me.btn_Start.Location = New System.Drawing.Point(12, 12)
+        Me.btn_Start.Name = "btn_Start"
+        Me.btn_Start.Size = New System.Drawing.Size(100, 30)
+        Me.btn_Start.TabIndex = 2
+        Me.btn_Start.Text = "开始测试"
+        Me.btn_Start.UseVisualStyleBackColor = True
+        '
+        'Grid1
+        '
+        Me.Grid1.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+            Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.Grid1.Location = New System.Drawing.Point(12, 48)
+        Me.Grid1.Name = "Grid1"
+        Me.Grid1.Size = New System.Drawing.Size(776, 250)
+        Me.Grid1.TabIndex = 3
+        '
+        'RichTextBox1
+        '
+        Me.RichTextBox1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.RichTextBox1.Location = New System.Drawing.Point(12, 304)
+        Me.RichTextBox1.Name = "RichTextBox1"
+        Me.RichTextBox1.Size = New System.Drawing.Size(776, 118)
+        Me.RichTextBox1.TabIndex = 4
+        Me.RichTextBox1.Text = ""
+        '
         'ZQ_Phobos_T2_FT_FrmStartionTest
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(800, 450)
+        Me.Controls.Add(Me.RichTextBox1)
+        Me.Controls.Add(Me.Grid1)
+        Me.Controls.Add(Me.btn_Start)
         Me.Controls.Add(Me.StatusStrip1)
         Me.Name = "ZQ_Phobos_T2_FT_FrmStartionTest"
         Me.Text = "ZQ_Phobos_T2_FT"
@@ -80,4 +119,7 @@ Partial Class ZQ_Phobos_T2_FrmStationTest
     Friend WithEvents timer_AutoFindCommPort As Timer
     Friend WithEvents SerialPort1 As IO.Ports.SerialPort
     Friend WithEvents SerialPort2 As IO.Ports.SerialPort
+    Friend WithEvents btn_Start As Button
+    Friend WithEvents Grid1 As FlexCell.Grid
+    Friend WithEvents RichTextBox1 As RichTextBox
 End Class

@@ -20,6 +20,9 @@ Public Class ZQ_Phobos_T2_FrmStationTest
     Dim g_LastRcvdDataCnt As ULong
     Dim g_NoRcvdData_Cnt As Integer = 0
 
+    Dim g_MainTest As MainTest
+    Dim WithEvents g_Uart1089Client As Uart_1089_Client
+
     Dim g_LstCommPort As New List(Of String)
     Dim g_port_pointer_for_AutoConnect As Integer = 0
 
@@ -214,6 +217,51 @@ Public Class ZQ_Phobos_T2_FrmStationTest
     ''' While connected, no new frame for 3 seconds means the scale is lost: the port is closed and
     ''' the search starts again.
     ''' </summary>
+    Private Sub ZQ_Phobos_T2_FrmStationTest_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        g_MainTest = New MainTest(Grid1)
+        g_Uart1089Client = New Uart_1089_Client(SerialPort2, RichTextBox1, Grid1, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Queues every row of the command table, in order, on the board's port.
+    ''' </summary>
+    Private Sub btn_Start_Click(sender As Object, e As EventArgs) Handles btn_Start.Click
+        If Not SerialPort2.IsOpen Then SerialPort2.Open()
+        For row = 1 To Grid1.Rows - 1
+            g_Uart1089Client.UArtSendData(New Uart_1089 With {
+                .Rowid = row,
+                .SendData = Grid1.Cell(row, MainTest.ColNames.SendData).Text,
+                .Resendnum = Val(Grid1.Cell(row, MainTest.ColNames.RetryCount).Text),
+                .WaitIinterval = Val(Grid1.Cell(row, MainTest.ColNames.RetryInterval).Text),
+                .SendIinterval = Val(Grid1.Cell(row, MainTest.ColNames.ReadInterval).Text)})
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Each reply line belongs to the command at the head of the send queue.
+    ''' </summary>
+    Private Sub SerialPort2_DataReceived(sender As Object, e As IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort2.DataReceived
+        Dim reply As String = SerialPort2.ReadLine()
+        Dim head As Uart_1089 = g_Uart1089Client.SendDataList(0)
+        head.CmdReadResult = g_MainTest.ParsingRowRead(head.Rowid, reply)
+        head.CmdReadStat = True
+    End Sub
+
+    Private Sub g_Uart1089Client_TestEnd(ispass As Boolean) Handles g_Uart1089Client.TestEnd
+        Dim verdict As String = $"测试{If(ispass, "通过", "失败")}：温度 {g_MainTest.GetUtsData("tempre")}，湿度 {g_MainTest.GetUtsData("humiture")}，电流 {g_MainTest.GetUtsData("run")}，峰值电流 {g_MainTest.GetUtsData("current")}"
+        g_Uart1089Client.SetCommunicationData_txt("", Color.Black, verdict, If(ispass, Color.Green, Color.Red))
+        WriteInfoLog(verdict)
+    End Sub
+
+    ''' <summary>
+    ''' Closed, or disposed with the host's window: the send thread ends and the board's port closes.
+    ''' A form that was never shown has no client.
+    ''' </summary>
+    Private Sub ZQ_Phobos_T2_FrmStationTest_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        g_Uart1089Client?.TaskClose(True)
+        g_Uart1089Client?.Colose_Uart()
+    End Sub
+
     Private Sub timer_Rcvd_Timeout_Tick(sender As Object, e As EventArgs) Handles timer_Rcvd_Timeout.Tick
         If g_Current_AutoConnectStatus <> AutoConnectComportStatus_Enum.Connected OrElse g_ScaleData.updateCnt <> g_LastRcvdDataCnt Then
             g_LastRcvdDataCnt = g_ScaleData.updateCnt

@@ -38,7 +38,7 @@ Public Class Cell
 End Class
 
 Public Class Grid
-    Inherits Control
+    Inherits ScrollableControl
 
     Private Const RowHeight As Integer = 20
     Friend ReadOnly Texts As New List(Of String())
@@ -53,6 +53,7 @@ Public Class Grid
 
     Public Sub New()
         DoubleBuffered = True
+        AutoScroll = True
     End Sub
 
     Public Property Cols As Integer
@@ -106,6 +107,8 @@ Public Class Grid
 
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
         e.Graphics.Clear(BackColorBkg)
+        AutoScrollMinSize = New Size(_columns.Sum(Function(c) c.Width), Rows * RowHeight)
+        e.Graphics.TranslateTransform(AutoScrollPosition.X, AutoScrollPosition.Y)
         Dim x = 0
         For c = 0 To Cols - 1
             Dim w = If(ExtendLastCol AndAlso c = Cols - 1, Math.Max(_columns(c).Width, Width - x), _columns(c).Width)
@@ -115,7 +118,7 @@ Public Class Grid
                 e.Graphics.DrawRectangle(Pens.Gray, box)
                 Dim txt = If(c = 0 AndAlso r > 0 AndAlso DisplayRowNumber, r.ToString, Texts(r)(c))
                 TextRenderer.DrawText(e.Graphics, txt, Font, box, ForeColor,
-                                      TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
+                                      TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.SingleLine)
             Next
             x += w
         Next
