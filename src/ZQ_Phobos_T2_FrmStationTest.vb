@@ -213,10 +213,6 @@ Public Class ZQ_Phobos_T2_FrmStationTest
 
     End Sub
 
-    ''' <summary>
-    ''' While connected, no new frame for 3 seconds means the scale is lost: the port is closed and
-    ''' the search starts again.
-    ''' </summary>
     Private Sub ZQ_Phobos_T2_FrmStationTest_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         g_MainTest = New MainTest(Grid1)
         g_Uart1089Client = New Uart_1089_Client(SerialPort2, RichTextBox1, Grid1, Nothing)
@@ -262,6 +258,10 @@ Public Class ZQ_Phobos_T2_FrmStationTest
         g_Uart1089Client?.Colose_Uart()
     End Sub
 
+    ''' <summary>
+    ''' While connected, no new frame for 3 seconds means the scale is lost: the port is closed and
+    ''' the search starts again.
+    ''' </summary>
     Private Sub timer_Rcvd_Timeout_Tick(sender As Object, e As EventArgs) Handles timer_Rcvd_Timeout.Tick
         If g_Current_AutoConnectStatus <> AutoConnectComportStatus_Enum.Connected OrElse g_ScaleData.updateCnt <> g_LastRcvdDataCnt Then
             g_LastRcvdDataCnt = g_ScaleData.updateCnt
