@@ -60,15 +60,17 @@ Public Class Uart_1089_Client
 
         Do While IsSendThresdflag = True
 
-            ' With an empty queue the loop keeps polling until an item is queued or
-            ' IsSendThresdflag turns False.
-            If SendDataList.Count < 1 Then Continue Do
+            ' The UI thread adds to the queue, so it is read and changed only under its lock.
+            Dim DevicePowerON As Uart_1089
+            SyncLock SendDataList
+                ' With an empty queue the loop keeps polling until an item is queued or
+                ' IsSendThresdflag turns False.
+                If SendDataList.Count < 1 Then Continue Do
 
-            ' Only the head item is worked on, and it stays at index 0 until a pass or fail
-            ' removes it, so commands finish strictly in queue order.
-            Dim DevicePowerON As Uart_1089 = SendDataList.Item(0)
-            ' List.Add from the UI thread counts the item before it stores it; poll again until it is there.
-            If DevicePowerON Is Nothing Then Continue Do
+                ' Only the head item is worked on, and it stays at index 0 until a pass or fail
+                ' removes it, so commands finish strictly in queue order.
+                DevicePowerON = SendDataList.Item(0)
+            End SyncLock
 
             ' Helper threads are started on the first send of an item that has Cycleflag set.
             If DevicePowerON.SendNumber = 1 And DevicePowerON.Cycleflag = True Then
@@ -89,7 +91,9 @@ Public Class Uart_1089_Client
                         '成功
 
 
-                        SendDataList.RemoveAt(0)
+                        SyncLock SendDataList
+                            SendDataList.RemoveAt(0)
+                        End SyncLock
                         ' Only this exact command string ends the test, and TestEnd reports
                         ' whether it passed.
                         If DevicePowerON.SendData.Equals("SET_PPS_OUTP:OFF") Then
@@ -123,7 +127,9 @@ Public Class Uart_1089_Client
                             '失敗值
                             DetermineResults(_grid, DevicePowerON.Rowid, "FALSE")
 
-                            SendDataList.RemoveAt(0)
+                            SyncLock SendDataList
+                                SendDataList.RemoveAt(0)
+                            End SyncLock
                             If DevicePowerON.SendData.Equals("SET_PPS_OUTP:OFF") Then
                                 RaiseEvent TestEnd(False)
                             End If
@@ -154,7 +160,9 @@ Public Class Uart_1089_Client
                         '失敗值
                         DetermineResults(_grid, DevicePowerON.Rowid, "FALSE")
 
-                        SendDataList.RemoveAt(0)
+                        SyncLock SendDataList
+                            SendDataList.RemoveAt(0)
+                        End SyncLock
                         If DevicePowerON.SendData.Equals("SET_PPS_OUTP:OFF") Then
                             RaiseEvent TestEnd(False)
                         End If
@@ -225,7 +233,9 @@ Public Class Uart_1089_Client
 
         ' Items queued while the port is closed are dropped without notice.
         If _Uart.IsOpen Then
-            SendDataList.Add(uartdata)
+            SyncLock SendDataList
+                SendDataList.Add(uartdata)
+            End SyncLock
         Else
         End If
 

@@ -156,7 +156,7 @@ Public Class ZQ_Phobos_T2_FrmStationTest
     Private Sub SerialPort1_DataReceived(sender As Object, e As IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
         '串口接收事件。
 
-        If SerialPort1.ReadBufferSize > 0 Then
+        If SerialPort1.BytesToRead > 0 Then
             g_strRcvd += SerialPort1.ReadLine()
             g_LastRcvdData_TimePoint = Date.Now
         End If
@@ -238,7 +238,12 @@ Public Class ZQ_Phobos_T2_FrmStationTest
     ''' </summary>
     Private Sub SerialPort2_DataReceived(sender As Object, e As IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort2.DataReceived
         Dim reply As String = SerialPort2.ReadLine()
-        Dim head As Uart_1089 = g_Uart1089Client.SendDataList(0)
+        Dim head As Uart_1089
+        SyncLock g_Uart1089Client.SendDataList
+            ' The send thread may have just removed the last command.
+            If g_Uart1089Client.SendDataList.Count = 0 Then Return
+            head = g_Uart1089Client.SendDataList(0)
+        End SyncLock
         head.CmdReadResult = g_MainTest.ParsingRowRead(head.Rowid, reply)
         head.CmdReadStat = True
     End Sub

@@ -15,6 +15,9 @@ Public Class HostTests
 
     ''' <summary>A pair of joined pseudo-terminals, linked as the two paths given.</summary>
     Public Shared Function PtyPair(a As String, b As String) As Process
+        ' Links left by an earlier, killed pair may point at terminals in use again.
+        IO.File.Delete(a)
+        IO.File.Delete(b)
         Dim socat = Process.Start("socat", $"PTY,link={a},raw,echo=0 PTY,link={b},raw,echo=0")
         Do Until IO.File.Exists(a) AndAlso IO.File.Exists(b)
             Threading.Thread.Sleep(50)
