@@ -12,9 +12,9 @@ Public Class Uart_1089
     '最后一次的发送时间
     Public SendDate As DateTime
     '发送间隔
-    Public SendIinterval As Integer = 8000
+    Public SendInterval As Integer = 8000
     '等待时间
-    Public WaitIinterval As Integer = 100
+    Public WaitInterval As Integer = 100
     '发送的帧
     Public SendData As String
     Public SendFrame As Integer = 0

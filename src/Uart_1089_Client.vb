@@ -4,20 +4,20 @@ Public Class Uart_1089_Client
     Private _RichTextBox1 As RichTextBox
     Private _IsCycleflag As Boolean = False
     Public SendDataList As New List(Of Uart_1089)
-    Private _tooplabel As Label
-    Public IsSendThresdflag As Boolean = True
+    Private _toolLabel As Label
+    Public IsSendThreadflag As Boolean = True
     Private _Task As Threading.Thread
     Private _grid As FlexCell.Grid
     Private _ThreadBuff() As Threading.Thread
 
-    Public Sub New(ByVal SerialPort1 As SerialPort, ByVal RichTextBox1 As RichTextBox, ByVal grd As FlexCell.Grid, ByVal tooplabel As Label, ByVal ParamArray ThreadBuff() As Threading.Thread)
+    Public Sub New(ByVal SerialPort1 As SerialPort, ByVal RichTextBox1 As RichTextBox, ByVal grd As FlexCell.Grid, ByVal toolLabel As Label, ByVal ParamArray ThreadBuff() As Threading.Thread)
 
         _Uart = SerialPort1
         _RichTextBox1 = RichTextBox1
-        _Task = New Threading.Thread(AddressOf SnedUartThread)
+        _Task = New Threading.Thread(AddressOf SendUartThread)
 
         _grid = grd
-        _tooplabel = tooplabel
+        _toolLabel = toolLabel
         _ThreadBuff = ThreadBuff
         _Task.Start()
 
@@ -35,7 +35,7 @@ Public Class Uart_1089_Client
 
         Else
             If _Task.IsAlive = False Then
-                _Task = New Threading.Thread(AddressOf SnedUartThread)
+                _Task = New Threading.Thread(AddressOf SendUartThread)
                 _Task.Start()
             End If
 
@@ -43,7 +43,7 @@ Public Class Uart_1089_Client
     End Sub
 
 
-    Public Sub Colose_Uart()
+    Public Sub Close_Uart()
 
         If IsNothing(_Uart) Then Exit Sub
         If _Uart.IsOpen Then _Uart.Close()
@@ -56,15 +56,15 @@ Public Class Uart_1089_Client
 
     End Function
 
-    Private Sub SnedUartThread()
+    Private Sub SendUartThread()
 
-        Do While IsSendThresdflag = True
+        Do While IsSendThreadflag = True
 
             ' The UI thread adds to the queue, so it is read and changed only under its lock.
             Dim DevicePowerON As Uart_1089
             SyncLock SendDataList
                 ' With an empty queue the loop keeps polling until an item is queued or
-                ' IsSendThresdflag turns False.
+                ' IsSendThreadflag turns False.
                 If SendDataList.Count < 1 Then Continue Do
 
                 ' Only the head item is worked on, and it stays at index 0 until a pass or fail
@@ -105,7 +105,7 @@ Public Class Uart_1089_Client
                         If DevicePowerON.SendNumber < DevicePowerON.Resendnum OrElse DevicePowerON.Cycleflag = True Then '重發
                             ' This sleep blocks the whole send loop, so no other queued command
                             ' moves during it.
-                            System.Threading.Thread.Sleep(DevicePowerON.WaitIinterval)
+                            System.Threading.Thread.Sleep(DevicePowerON.WaitInterval)
                             _Uart.Write(DevicePowerON.SendData) '開啟電源
                             Console.WriteLine(DevicePowerON.SendData)
                             DevicePowerON.CmdStat = True
@@ -138,13 +138,13 @@ Public Class Uart_1089_Client
                         End If
                     End If
                 Else
-                    ' Ticks are 100 ns, so SendIinterval * 10,000 ticks is SendIinterval
+                    ' Ticks are 100 ns, so SendInterval * 10,000 ticks is SendInterval
                     ' milliseconds; e.g. 500 gives 5,000,000 ticks, a 0.5 s reply timeout.
-                    Dim intmms As Double = DevicePowerON.SendIinterval * 1000 * 10
+                    Dim intmms As Double = DevicePowerON.SendInterval * 1000 * 10
                     If (Now.Ticks - DevicePowerON.SendDate.Ticks) < intmms Then Continue Do
 
                     If DevicePowerON.SendNumber < DevicePowerON.Resendnum OrElse DevicePowerON.Cycleflag = True Then '重發
-                        System.Threading.Thread.Sleep(DevicePowerON.WaitIinterval)
+                        System.Threading.Thread.Sleep(DevicePowerON.WaitInterval)
                         _Uart.Write(DevicePowerON.SendData) '開啟電源
                         DevicePowerON.CmdStat = True
                         DevicePowerON.CmdReadStat = False
@@ -198,12 +198,12 @@ Public Class Uart_1089_Client
 
     End Function
 
-    Delegate Sub delegate_SearchSetMAC_Change(ByVal Cmd As String, ByVal cmdcolor As Color, ByVal txt As String, ByVal txtcolor As Color)
+    Delegate Sub delegate_SetCommunicationData_txt(ByVal Cmd As String, ByVal cmdcolor As Color, ByVal txt As String, ByVal txtcolor As Color)
     Public Sub SetCommunicationData_txt(ByVal Cmd As String, ByVal cmdcolor As Color, ByVal txt As String, ByVal txtcolor As Color) '設置文字顏色
 
         ' Calls from the send thread are re-run on the UI thread through Invoke.
         If _RichTextBox1.InvokeRequired Then
-            Dim d As New delegate_SearchSetMAC_Change(AddressOf SetCommunicationData_txt)
+            Dim d As New delegate_SetCommunicationData_txt(AddressOf SetCommunicationData_txt)
             _RichTextBox1.Invoke(d, New Object() {Cmd, cmdcolor, txt, txtcolor})
         Else
 

@@ -228,8 +228,8 @@ Public Class ZQ_Phobos_T2_FrmStationTest
                 .Rowid = row,
                 .SendData = Grid1.Cell(row, MainTest.ColNames.SendData).Text,
                 .Resendnum = Val(Grid1.Cell(row, MainTest.ColNames.RetryCount).Text),
-                .WaitIinterval = Val(Grid1.Cell(row, MainTest.ColNames.RetryInterval).Text),
-                .SendIinterval = Val(Grid1.Cell(row, MainTest.ColNames.ReadInterval).Text)})
+                .WaitInterval = Val(Grid1.Cell(row, MainTest.ColNames.RetryInterval).Text),
+                .SendInterval = Val(Grid1.Cell(row, MainTest.ColNames.ReadInterval).Text)})
         Next
     End Sub
 
@@ -260,7 +260,7 @@ Public Class ZQ_Phobos_T2_FrmStationTest
     ''' </summary>
     Private Sub ZQ_Phobos_T2_FrmStationTest_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
         g_Uart1089Client?.TaskClose(True)
-        g_Uart1089Client?.Colose_Uart()
+        g_Uart1089Client?.Close_Uart()
     End Sub
 
     ''' <summary>
