@@ -15,7 +15,7 @@ Public Class MainTest
 
     Public Userkeyval_ComboBox As ComboBox
 
-    Public Userkeyval_Rictext As RichTextBox
+    Public Userkeyval_RichText As RichTextBox
 
     Public Label2 As Label
 
@@ -37,16 +37,16 @@ Public Class MainTest
     Public split_Curr_Peak_2 As String
 
 
-    Public split_Curr_peak_3 As String
+    Public split_Curr_Peak_3 As String
 
 
-    Public split_Curr_peak_4 As String
+    Public split_Curr_Peak_4 As String
 
 
     Public split_Temp As String
 
 
-    Public split_HumidityAs As String
+    Public split_Humidity As String
 
 
 
@@ -119,7 +119,7 @@ Public Class MainTest
         UartSendDataList(AllDataList, "读取平均电流(轮询直到勾选的属性测试结束)", "uts", "RUN", "10", "max", "100", "300", "split", "", "", "", "", "", "")
         UartSendDataList(AllDataList, "发送关闭电源命令", "uts", "SET_PPS_OUTP:OFF", "SET_PPS_OUTP:OFF:TRUE", "3", "100", "300", "comparison", "", "", "", "", "", "")
 
-        Grid5AddRow(AllDataList)
+        GridAddRow(AllDataList)
     End Sub
 
     ''' <summary>
@@ -136,7 +136,7 @@ Public Class MainTest
 
     End Function
 
-    Public Sub Grid5AddRow(SendDatalist As List(Of List(Of String)))
+    Public Sub GridAddRow(SendDatalist As List(Of List(Of String)))
         If SendDatalist.Count < 1 Then Return
         For h = 0 To SendDatalist.Count - 1
             Dim SendDataItem = SendDatalist(h)
@@ -157,7 +157,7 @@ Public Class MainTest
         ' Row 0 is the header, so it and rows past the end return False.
         If rowid = 0 OrElse rowid >= theGrid.Rows Then Return False
         '记录
-        Me.SettheGridt(theGrid, rowid, ColNames.TestVal, readStr)
+        Me.SetGridText(theGrid, rowid, ColNames.TestVal, readStr)
 
 
         ' Mode is matched by substring, and comparison is tested before split.
@@ -179,10 +179,10 @@ Public Class MainTest
             split_Curr_4 = ""
             split_Curr_Peak_1 = ""
             split_Curr_Peak_2 = ""
-            split_Curr_peak_3 = ""
-            split_Curr_peak_4 = ""
+            split_Curr_Peak_3 = ""
+            split_Curr_Peak_4 = ""
             split_Temp = ""
-            split_HumidityAs = ""
+            split_Humidity = ""
             Dim strState() = readStr.Split(","c)
 
             ' Fields are taken by position 0 to 9, so the count must equal PassResult exactly; the
@@ -194,10 +194,10 @@ Public Class MainTest
                 split_Curr_4 = strState(3)
                 split_Curr_Peak_1 = strState(4)
                 split_Curr_Peak_2 = strState(5)
-                split_Curr_peak_3 = strState(6)
-                split_Curr_peak_4 = strState(7)
+                split_Curr_Peak_3 = strState(6)
+                split_Curr_Peak_4 = strState(7)
                 split_Temp = strState(8)
-                split_HumidityAs = strState(9)
+                split_Humidity = strState(9)
 
             Else
                 Return False
@@ -208,16 +208,16 @@ Public Class MainTest
     End Function
 
 
-    Public Sub SettheGridt(tablegrid As Grid, trowel As Integer, tcol As Integer, txt As String)
+    Public Sub SetGridText(tablegrid As Grid, trow As Integer, tcol As Integer, txt As String)
         ' Invoke runs the update on the grid's thread and waits for it.
         If tablegrid.InvokeRequired Then
-            tablegrid.Invoke(New IPSetUILabeltext(AddressOf SettheGridt), tablegrid, trowel, tcol, txt)
+            tablegrid.Invoke(New IPSetGridText(AddressOf SetGridText), tablegrid, trow, tcol, txt)
         Else
-            tablegrid.Cell(trowel, tcol).Text = txt
+            tablegrid.Cell(trow, tcol).Text = txt
         End If
     End Sub
 
-    Public Delegate Sub IPSetUILabeltext(tablegrid As Grid, trowel As Integer, tcol As Integer, txt As String)
+    Public Delegate Sub IPSetGridText(tablegrid As Grid, trow As Integer, tcol As Integer, txt As String)
 
 
 
@@ -229,12 +229,12 @@ Public Class MainTest
         If attri.ToLower.Equals("tempre") Then
             Return split_Temp
         ElseIf attri.ToLower.Equals("humiture") Then
-            Return split_HumidityAs
+            Return split_Humidity
         ElseIf attri.ToLower.Equals("run") Then
             Dim s1 = split_Curr_1 + "," + split_Curr_2 + "," + split_Curr_3 + "," + split_Curr_4
             Return s1
         ElseIf attri.ToLower.Equals("current") Then
-            Dim s2 = split_Curr_Peak_1 + "," + split_Curr_Peak_2 + "," + split_Curr_peak_3 + "," + split_Curr_peak_4
+            Dim s2 = split_Curr_Peak_1 + "," + split_Curr_Peak_2 + "," + split_Curr_Peak_3 + "," + split_Curr_Peak_4
             Return s2
         End If
         Return ""

@@ -40,8 +40,8 @@ Public Class TestTableAttribute
     ''' Dictionary.Add throws on a repeated column name, so call AddSelfClear before filling a new
     ''' record.
     ''' </summary>
-    Public Sub AddSelfAttribute(clunm As String, val As String)
-        AddSelf.Add(clunm, val)
+    Public Sub AddSelfAttribute(colName As String, val As String)
+        AddSelf.Add(colName, val)
     End Sub
 
     Public Sub AddSelfClear()

@@ -242,26 +242,26 @@ Public Class Uart_1089_Client
 
 
     End Sub
-    Private Sub DetermineResults(ByVal tablegrid As FlexCell.Grid, ByVal trowel As Integer, ByVal result As String)
+    Private Sub DetermineResults(ByVal tablegrid As FlexCell.Grid, ByVal trow As Integer, ByVal result As String)
 
         ' A row whose column 5 reads "max" is always marked PASS in column 12, whatever the
         ' result.
-        If tablegrid.Cell(trowel, 5).Text.Trim.Equals("max") Then
-            SettheGridt(tablegrid, 12, trowel, "PASS")
+        If tablegrid.Cell(trow, 5).Text.Trim.Equals("max") Then
+            SetGridText(tablegrid, 12, trow, "PASS")
             Exit Sub
         End If
 
-        SettheGridt(tablegrid, 12, trowel, result)
+        SetGridText(tablegrid, 12, trow, result)
 
 
     End Sub
-    Delegate Sub IPSetUILabeltext(ByVal tablegrid As FlexCell.Grid, ByVal tcol As Integer, ByVal trowel As Integer, ByVal txt As String)
-    Private Sub SettheGridt(ByVal tablegrid As FlexCell.Grid, ByVal tcol As Integer, ByVal trowel As Integer, ByVal txt As String)
+    Delegate Sub IPSetGridText(ByVal tablegrid As FlexCell.Grid, ByVal tcol As Integer, ByVal trow As Integer, ByVal txt As String)
+    Private Sub SetGridText(ByVal tablegrid As FlexCell.Grid, ByVal tcol As Integer, ByVal trow As Integer, ByVal txt As String)
         ' Grid cells are written only on the UI thread.
         If tablegrid.InvokeRequired Then
-            tablegrid.Invoke(New IPSetUILabeltext(AddressOf SettheGridt), New Object() {tablegrid, tcol, trowel, txt})
+            tablegrid.Invoke(New IPSetGridText(AddressOf SetGridText), New Object() {tablegrid, tcol, trow, txt})
         Else
-            tablegrid.Cell(trowel, tcol).Text = txt
+            tablegrid.Cell(trow, tcol).Text = txt
         End If
 
     End Sub
