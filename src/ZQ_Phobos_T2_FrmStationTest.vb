@@ -13,9 +13,9 @@ Public Class ZQ_Phobos_T2_FrmStationTest
     Private _utsApp As UtsAppForm = UtsAppForm.AppForm
     Private _stationPlan As StationPackagePlan
 
-    Dim g_ScaleData As ScaleData_Strut
+    Dim g_ScaleData As ScaleData_Struct
     Dim g_strRcvd As String = ""
-    Dim g_isScal_Connected As Boolean = False
+    Dim g_isScale_Connected As Boolean = False
     Dim g_LastRcvdData_TimePoint As Date
     Dim g_LastRcvdDataCnt As ULong
     Dim g_NoRcvdData_Cnt As Integer = 0
@@ -44,7 +44,7 @@ Public Class ZQ_Phobos_T2_FrmStationTest
     ''' weight_g always holds grams, and weight_unit keeps the unit the scale sent. updateCnt rises
     ''' once per fully parsed frame.
     ''' </summary>
-    Private Structure ScaleData_Strut
+    Private Structure ScaleData_Struct
         Dim isStable As ScaleIsStable_Enum
         Dim weight_g As Double
         Dim weight_unit As ScaleUnit_Enum
@@ -98,7 +98,7 @@ Public Class ZQ_Phobos_T2_FrmStationTest
     ''' gives way to the next one. After the last port the list is read again.
     ''' </summary>
     Private Sub timer_AutoFindCommPort_Tick(sender As Object, e As EventArgs) Handles timer_AutoFindCommPort.Tick
-        If g_isScal_Connected Then
+        If g_isScale_Connected Then
             If g_Current_AutoConnectStatus <> AutoConnectComportStatus_Enum.Connected Then
                 g_Current_AutoConnectStatus = AutoConnectComportStatus_Enum.Connected
                 tss_CommPort.Text = SerialPort1.PortName
@@ -192,8 +192,8 @@ Public Class ZQ_Phobos_T2_FrmStationTest
                 End If
 
                 ' Characters 13-19 hold the weight. For example, 1.250 kg is stored as 1250 g.
-                Dim strWhegiht As String = Mid(g_strRcvd, 13, 7).Trim
-                If Double.TryParse(strWhegiht, g_ScaleData.weight_g) Then
+                Dim strWeight As String = Mid(g_strRcvd, 13, 7).Trim
+                If Double.TryParse(strWeight, g_ScaleData.weight_g) Then
                     If g_ScaleData.weight_unit = ScaleUnit_Enum.kg Then
                         g_ScaleData.weight_g = g_ScaleData.weight_g * 1000
                     End If
@@ -205,7 +205,7 @@ Public Class ZQ_Phobos_T2_FrmStationTest
                 g_ScaleData.updateCnt += 1
                 g_ScaleData.isDataReady = True
 
-                g_isScal_Connected = True
+                g_isScale_Connected = True
             End If
             g_strRcvd = ""
         End If
@@ -274,7 +274,7 @@ Public Class ZQ_Phobos_T2_FrmStationTest
         End If
         If (Date.Now - g_LastRcvdData_TimePoint).TotalSeconds < 3 Then Return
 
-        g_isScal_Connected = False
+        g_isScale_Connected = False
         g_Current_AutoConnectStatus = AutoConnectComportStatus_Enum.Disconnected
         tss_CommPort.Text = "未连接"
         WriteInfoLog($"电子秤连接丢失：{SerialPort1.PortName}")
