@@ -84,7 +84,7 @@ Public Class MainTest
             ' Redraw stays off while the columns are set up, then one Refresh paints them; Rows =
             ' 1 drops every row but the header.
             .AutoRedraw = False
-            .Cols = 15
+            .Cols = ColNames.Max
             .Rows = 1
             .ExtendLastCol = True
             .DisplayRowNumber = True
@@ -139,8 +139,7 @@ Public Class MainTest
     Public Sub GridAddRow(SendDatalist As List(Of List(Of String)))
         If SendDatalist.Count < 1 Then Return
         For h = 0 To SendDatalist.Count - 1
-            Dim SendDataItem = SendDatalist(h)
-            AddRowToTable(theGrid, SendDataItem)
+            AddRowToTable(theGrid, SendDatalist(h))
         Next
     End Sub
 
@@ -231,11 +230,9 @@ Public Class MainTest
         ElseIf attri.ToLower.Equals("humiture") Then
             Return split_Humidity
         ElseIf attri.ToLower.Equals("run") Then
-            Dim s1 = split_Curr_1 + "," + split_Curr_2 + "," + split_Curr_3 + "," + split_Curr_4
-            Return s1
+            Return split_Curr_1 + "," + split_Curr_2 + "," + split_Curr_3 + "," + split_Curr_4
         ElseIf attri.ToLower.Equals("current") Then
-            Dim s2 = split_Curr_Peak_1 + "," + split_Curr_Peak_2 + "," + split_Curr_Peak_3 + "," + split_Curr_Peak_4
-            Return s2
+            Return split_Curr_Peak_1 + "," + split_Curr_Peak_2 + "," + split_Curr_Peak_3 + "," + split_Curr_Peak_4
         End If
         Return ""
     End Function

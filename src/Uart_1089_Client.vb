@@ -140,8 +140,7 @@ Public Class Uart_1089_Client
                 Else
                     ' Ticks are 100 ns, so SendInterval * 10,000 ticks is SendInterval
                     ' milliseconds; e.g. 500 gives 5,000,000 ticks, a 0.5 s reply timeout.
-                    Dim intmms As Double = DevicePowerON.SendInterval * 1000 * 10
-                    If (Now.Ticks - DevicePowerON.SendDate.Ticks) < intmms Then Continue Do
+                    If (Now.Ticks - DevicePowerON.SendDate.Ticks) < DevicePowerON.SendInterval * TimeSpan.TicksPerMillisecond Then Continue Do
 
                     If DevicePowerON.SendNumber < DevicePowerON.Resendnum OrElse DevicePowerON.Cycleflag = True Then '重發
                         System.Threading.Thread.Sleep(DevicePowerON.WaitInterval)
@@ -207,9 +206,6 @@ Public Class Uart_1089_Client
             _RichTextBox1.Invoke(d, New Object() {Cmd, cmdcolor, txt, txtcolor})
         Else
 
-            If String.IsNullOrEmpty(Cmd) Then
-            Else
-            End If
             With _RichTextBox1
                 .SuspendLayout()
 
@@ -236,7 +232,6 @@ Public Class Uart_1089_Client
             SyncLock SendDataList
                 SendDataList.Add(uartdata)
             End SyncLock
-        Else
         End If
 
 
@@ -246,12 +241,12 @@ Public Class Uart_1089_Client
 
         ' A row whose column 5 reads "max" is always marked PASS in column 12, whatever the
         ' result.
-        If tablegrid.Cell(trow, 5).Text.Trim.Equals("max") Then
-            SetGridText(tablegrid, 12, trow, "PASS")
+        If tablegrid.Cell(trow, MainTest.ColNames.RetryCount).Text.Trim.Equals("max") Then
+            SetGridText(tablegrid, MainTest.ColNames.TestResult, trow, "PASS")
             Exit Sub
         End If
 
-        SetGridText(tablegrid, 12, trow, result)
+        SetGridText(tablegrid, MainTest.ColNames.TestResult, trow, result)
 
 
     End Sub
